@@ -75,6 +75,11 @@ Namespace Global.System.IO.Ports
             fd = -1
         End Sub
 
+        Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+            Close()
+            MyBase.Dispose(disposing)
+        End Sub
+
         Public Function ReadExisting() As String
             SyncLock received
                 ReadExisting = received.ToString()
