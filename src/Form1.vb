@@ -243,10 +243,10 @@ Public Class Form1
         End If
         If outTextBuffer.Length > 0 Then
             ' A trailing CRLF in the box is removed before appending, so the new text does not
-            ' open with a blank line.
+            ' open with a blank line. Any other ending is kept and the text goes after it.
             If TextBox1.TextLength > 2 Then
                 TextBox1.Select(TextBox1.Text.Length - 2, 2)
-                If TextBox1.SelectedText = vbCrLf Then TextBox1.SelectedText = ""
+                If TextBox1.SelectedText = vbCrLf Then TextBox1.SelectedText = "" Else TextBox1.Select(TextBox1.Text.Length, 0)
             Else
                 TextBox1.Select(0, 0)
             End If

@@ -79,6 +79,7 @@ Module ModGlobal
                                 Buffer.Remove(1)
                             Else : If Trim(Line.Replace(vbCr, " ").Replace(vbLf, " ")).Length Then
                                     OutText("Recieve: " + Line)
+                                    TryParseRep(Line)
                                     Buffer.Remove(1)
                                 End If
                             End If
@@ -394,7 +395,7 @@ Module ModGlobal
             n = Asc(Chr(Val("&h" + strIn.Substring(j, 2))))
             i = ((n And ((1 << (charLen - srcBits)) - 1)) << srcBits) _
                     Or nextByte
-            nextByte = (n >> (charLen - srcBits)) And (1 << srcBits) - 1
+            nextByte = (n >> (charLen - srcBits)) And (1 << (srcBits + 1)) - 1
             tempStr &= Chr(i)
             srcBits += 1
             ' After the seventh byte, a whole septet is left in nextByte and is emitted as the
