@@ -15,7 +15,7 @@ Module Module1
     ''' The array is marshalled both ways, so the first Size field reaches the API and the filled
     ''' entries come back.
     ''' </summary>
-    Public Declare Auto Function RasEnumEntries Lib "rasapi32.dll" (ByRef Reserved As String, ByRef Phonebook As String, <Out(), [In]()> _
+    Public Declare Unicode Function RasEnumEntries Lib "rasapi32.dll" (ByRef Reserved As String, ByRef Phonebook As String, <Out(), [In]()> _
 ByVal RasEntryNames As RASENTRYNAME(), ByRef CountOfBytes As Integer, ByRef CountOfEntries As Integer) As Integer
 
     Public Const RAS_MaxEntryName = 256

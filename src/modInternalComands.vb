@@ -33,8 +33,9 @@ Module modInternalComands
             Case "E"
                 OutText("Get RasError by Number:")
                 Dim errNumber As Integer = -1
-                ' Index 3 skips ".E ".
-                Integer.TryParse(text.Substring(3), errNumber)
+                ' The number starts at the fourth character, past ".E ". Without one, errNumber
+                ' stays -1.
+                If Not Integer.TryParse(Mid(text, 4), errNumber) Then errNumber = -1
                 If errNumber >= 0 Then
                     ' The API fills these 256 NUL characters in place, and their length is passed
                     ' as the buffer size.

@@ -10,8 +10,11 @@ Public Class ModemTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        App.Stop()
-        If Not modem.HasExited Then modem.Kill()
+        Try
+            App.Stop()
+        Finally
+            If Not modem.HasExited Then modem.Kill()
+        End Try
     End Sub
 
     <Fact>
