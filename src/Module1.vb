@@ -13,7 +13,8 @@ Module Module1
     Declare Function RasGetConnectionStatistics Lib "rasapi32" Alias "RasGetConnectionStatistics" (ByVal hRasConn As Integer, ByVal lpStatistics As Integer) As Integer
     ''' <summary>
     ''' The array is marshalled both ways, so the first Size field reaches the API and the filled
-    ''' entries come back.
+    ''' entries come back. Unicode is what Auto resolves to on NT-based Windows; Mono can't marshal
+    ''' ByRef strings with Auto.
     ''' </summary>
     Public Declare Unicode Function RasEnumEntries Lib "rasapi32.dll" (ByRef Reserved As String, ByRef Phonebook As String, <Out(), [In]()> _
 ByVal RasEntryNames As RASENTRYNAME(), ByRef CountOfBytes As Integer, ByRef CountOfEntries As Integer) As Integer
