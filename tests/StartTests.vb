@@ -1,7 +1,7 @@
 Public Class StartTests
     <Fact>
     Public Sub ListsPortsInNumericOrderAndPreselectsTheModem()
-        Dim modem As String = "HUAWEI Mobile Connect - 3G PC UI Interface (COM9)"
+        Dim modem As String = "Mobile Connect - 3G PC UI Interface (COM9)"
         RegisterUsbPort("COM9", modem)
         App.Start(NewDir("COM10", "COM3", "COM9"))
         Try
