@@ -100,6 +100,15 @@ Friend Module App
         GetType(Control).GetMethod("OnKeyUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Form.ComboBox2, {New KeyEventArgs(Keys.Enter)})
     End Sub
 
+    ''' <summary>Hands lines to ProcessBuffer as the serial port does, a flow report just in; call on the UI thread.</summary>
+    Friend Sub Receive(ParamArray lines As String())
+        LastDSFLOWRPTat = Now
+        For Each line In lines
+            Buffer.Add(line)
+        Next
+        ProcessBuffer()
+    End Sub
+
     Friend Function Terminal() As String
         Return [Do](Function() Form.TextBox1.Text)
     End Function

@@ -12,12 +12,10 @@ Public Class ParseTests
 
     ''' <summary>What a received line adds to the terminal at once (the "Recieve:" line follows on a tick).</summary>
     Private Function Parsed(line As String) As String
-        LastDSFLOWRPTat = Now
         Return App.Do(Function()
                           Form.TextBox1.Text = ""
                           outTextBuffer = ""
-                          Buffer.Add(line)
-                          ProcessBuffer()
+                          Receive(line)
                           Return Form.TextBox1.Text
                       End Function)
     End Function

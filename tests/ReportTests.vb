@@ -13,13 +13,7 @@ Public Class ReportTests
     End Sub
 
     Private Sub Process(ParamArray lines As String())
-        LastDSFLOWRPTat = Now
-        App.Do(Sub()
-                   For Each line In lines
-                       Buffer.Add(line)
-                   Next
-                   ProcessBuffer()
-               End Sub)
+        App.Do(Sub() Receive(lines))
     End Sub
 
     <Fact>
