@@ -60,6 +60,7 @@ Module modInternalComands
                     ' Assigning the WithEvents field moves the handlers below to the new process.
                     ' Output from a process started earlier no longer reaches this module.
                     proc = New Prc("Ping.exe", args)
+                    proc.Start()
                 End If
 
             Case "DIAL"
@@ -69,6 +70,7 @@ Module modInternalComands
                     args = GetConnectionBySubstring(args)
                     args = """" & args & """".Replace("""""", """")
                     proc = New Prc("rasdial", args)
+                    proc.Start()
                 Else
                     OutText("Вызов rasdial без параметра не поддерживается, для получения информации")
                     OutText("о наличии активного соединения используйте команду .RAS?")
@@ -78,6 +80,7 @@ Module modInternalComands
                 OutText("Call RASDIAL.EXE:")
                 ' Without arguments, rasdial reports the active connections.
                 proc = New Prc("rasdial", "")
+                proc.Start()
 
             Case "DROP"
                 OutText("Call RASDIAL.EXE:")
@@ -86,11 +89,13 @@ Module modInternalComands
                     OutText("Выполняем дроп соединения " & args)
                     args = """" & args & """".Replace("""""", """")
                     proc = New Prc("rasdial", args & " /d")
+                    proc.Start()
                 Else
                     OutText("Выполняем дроп ВСЕХ активных соединений " & args)
                     ' With no name, /d applies to all active connections, as the message above
                     ' says.
                     proc = New Prc("rasdial", "/d")
+                    proc.Start()
                 End If
 
             Case "CL"
@@ -113,6 +118,7 @@ Module modInternalComands
                     args = """" & args & """".Replace("""""", """")
                     ' -d dials the entry. GEDIT below uses -e to open its properties instead.
                     proc = New Prc("rasphone", "-d " & args)
+                    proc.Start()
                 Else
                     OutText("Для запуска подключения нужно указывать его имя, или уникальную часть имени")
                 End If
@@ -123,6 +129,7 @@ Module modInternalComands
                     args = GetConnectionBySubstring(args)
                     args = """" & args & """".Replace("""""", """")
                     proc = New Prc("rasphone", "-e " & args)
+                    proc.Start()
                 Else
                     OutText("Для редактирования свойств подключения нужно указывать его имя, или уникальную часть имени")
                 End If
@@ -220,6 +227,13 @@ Module modInternalComands
                 .RedirectStandardInput = Not bUseShellExecute
                 .RedirectStandardError = Not bUseShellExecute
             End With
+        End Sub
+
+        ''' <summary>
+        ''' Called once the module's WithEvents field holds this object, so that no line arrives
+        ''' before its handlers are attached.
+        ''' </summary>
+        Public Sub Start()
             ' Asynchronous reads can begin only after Start and only on redirected streams, so
             ' this path needs bUseShellExecute False.
             prcs.Start()
