@@ -9,12 +9,16 @@ Imports System.Text
 Module ModGlobal
 
     Public outTextBuffer As String = ""
+    Private ReadOnly outTextLock As New Object
 
     ''' <summary>
     ''' Lines accumulate until a reader takes outTextBuffer, each ending in CRLF.
     ''' </summary>
     Public Sub OutText(line As String)
-        outTextBuffer = outTextBuffer + line + vbCrLf
+        ' A child process's output and error lines arrive on two thread-pool threads at once.
+        SyncLock outTextLock
+            outTextBuffer = outTextBuffer + line + vbCrLf
+        End SyncLock
     End Sub
 
     Public USBports As Dictionary(Of String, String)
