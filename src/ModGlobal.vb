@@ -84,8 +84,9 @@ Module ModGlobal
                             Else : If Trim(Line.Replace(vbCr, " ").Replace(vbLf, " ")).Length Then
                                     OutText("Recieve: " + Line)
                                     TryParseRep(Line)
-                                    Buffer.Remove(1)
                                 End If
+                                ' A line of only spaces is shown nowhere, but it is taken off too.
+                                Buffer.Remove(1)
                             End If
                         End If
                     End If

@@ -64,12 +64,13 @@ Friend Module App
     End Sub
 
     Friend Sub [Stop]()
-        [Do](Sub()
-                 For Each balloon In Windows("BalloonWindow")
-                     balloon.Close()
-                 Next
-                 Form.Close()
-             End Sub)
+        ' Not waited for, so that a program that hangs fails its test instead of the whole run.
+        Form.BeginInvoke(Sub()
+                             For Each balloon In Windows("BalloonWindow")
+                                 balloon.Close()
+                             Next
+                             Form.Close()
+                         End Sub)
         Assert.True(stopped.WaitOne(10000), "Form1 did not close")
     End Sub
 

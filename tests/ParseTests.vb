@@ -31,6 +31,8 @@ Public Class ParseTests
         Dim unknown As String = Parsed("+CSQ: 99,7")
         Assert.StartsWith("Parsed:" & vbCrLf & "Signal Strength not known or not detectable" & vbCrLf & "Bit Error Rate is: 1", unknown)
         Assert.EndsWith("6 or greater", unknown)
+        ' A line of only spaces is taken off the buffer like any other.
+        Assert.True(Form.BeginInvoke(Sub() Receive(" ", "+CSQ: 20,99")).AsyncWaitHandle.WaitOne(5000), "ProcessBuffer did not return")
     End Sub
 
     <Fact>
