@@ -21,14 +21,14 @@ Module modInternalComands
         Select Case cmd
             Case "PDUE"
                 OutText("Encode PDU:")
-                ' The PDU text starts at index 6, just past ".PDUE ", so exactly one space must
-                ' follow the command.
-                OutText(encodePDU(text.Substring(6)))
+                ' The text is all that follows the first space, further spaces included; with no
+                ' space it is empty.
+                OutText(encodePDU(args))
 
             Case "PDUD"
                 OutText("Decode PDU:")
-                ' This uses the same offset as PDUE, because ".PDUD " is also six characters.
-                OutText(decodePDU(text.Substring(6)))
+                ' The same argument as PDUE's, without the spaces that hex digits never hold.
+                OutText(decodePDU(Trim(args)))
 
             Case "E"
                 OutText("Get RasError by Number:")

@@ -28,6 +28,9 @@ Public Class CommandTests
     Public Sub PacksAndUnpacksSevenBitText()
         Assert.Contains("Encode PDU:" & vbCrLf & "E8329BFD4697D9EC37" & vbCrLf, Run(".PDUE hellohello"))
         Assert.Contains("Decode PDU:" & vbCrLf & "hellohello" & vbCrLf, Run(".PDUD E8329BFD4697D9EC37"))
+        ' No text, or more than one space before the hex digits.
+        Assert.Contains("Encode PDU:" & vbCrLf & vbCrLf, Run(".PDUE"))
+        Assert.Contains("Decode PDU:" & vbCrLf & "hellohello" & vbCrLf, Run(".PDUD  E8329BFD4697D9EC37"))
     End Sub
 
     <Fact>
