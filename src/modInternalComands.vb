@@ -66,8 +66,10 @@ Module modInternalComands
             Case "DIAL"
                 OutText("Call RASDIAL.EXE:")
                 If args.Length > 0 Then
-                    ' This turns a partial name into the one matching connection.
+                    ' This turns a partial name into the one matching connection. When no single
+                    ' connection matches, the lookup has said why and nothing is run.
                     args = GetConnectionBySubstring(args)
+                    If args Is Nothing Then Exit Select
                     args = """" & args & """".Replace("""""", """")
                     proc = New Prc("rasdial", args)
                     proc.Start()
@@ -86,6 +88,7 @@ Module modInternalComands
                 OutText("Call RASDIAL.EXE:")
                 If args.Length > 0 Then
                     args = GetConnectionBySubstring(args)
+                    If args Is Nothing Then Exit Select
                     OutText("Выполняем дроп соединения " & args)
                     args = """" & args & """".Replace("""""", """")
                     proc = New Prc("rasdial", args & " /d")
@@ -115,6 +118,7 @@ Module modInternalComands
                 OutText("Call RASPHONE.EXE:")
                 If args.Length > 0 Then
                     args = GetConnectionBySubstring(args)
+                    If args Is Nothing Then Exit Select
                     args = """" & args & """".Replace("""""", """")
                     ' -d dials the entry. GEDIT below uses -e to open its properties instead.
                     proc = New Prc("rasphone", "-d " & args)
@@ -127,6 +131,7 @@ Module modInternalComands
                 OutText("Call RASPHONE.EXE:")
                 If args.Length > 0 Then
                     args = GetConnectionBySubstring(args)
+                    If args Is Nothing Then Exit Select
                     args = """" & args & """".Replace("""""", """")
                     proc = New Prc("rasphone", "-e " & args)
                     proc.Start()

@@ -24,6 +24,12 @@ Public Class CommandTests
         Return outTextBuffer
     End Function
 
+    ''' <summary>A name that matches no single connection starts no child: none of its lines come.</summary>
+    Private Sub RunsNothing(command As String)
+        Run(command)
+        Assert.Throws(Of TimeoutException)(Sub() WaitFor(Function() outTextBuffer.Contains("CMD:>"), 1))
+    End Sub
+
     <Fact>
     Public Sub PacksAndUnpacksSevenBitText()
         Assert.Contains("Encode PDU:" & vbCrLf & "E8329BFD4697D9EC37" & vbCrLf, Run(".PDUE hellohello"))
@@ -64,6 +70,8 @@ Public Class CommandTests
         Assert.Contains("Выполняем дроп ВСЕХ активных соединений", Run(".DROP", "completed"))
         Assert.Contains("CMD:> No connections", Run(".RAS?", "completed"))
         Assert.Contains("о наличии активного соединения используйте команду .RAS?", Run(".DIAL"))
+        RunsNothing(".DIAL xyz")
+        RunsNothing(".DROP internet")
     End Sub
 
     <Fact>
@@ -72,6 +80,8 @@ Public Class CommandTests
         Assert.Contains("CMD:> [Office VPN]" & vbCrLf & "CMD:> MEDIA=rastapi", Run(".GEDIT office", "MEDIA"))
         Assert.Contains("Для запуска подключения нужно указывать его имя", Run(".GDIAL"))
         Assert.Contains("Для редактирования свойств подключения нужно указывать его имя", Run(".GEDIT"))
+        RunsNothing(".GDIAL internet")
+        RunsNothing(".GEDIT xyz")
     End Sub
 
     <Fact>
