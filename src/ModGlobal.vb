@@ -315,14 +315,15 @@ Module ModGlobal
         If text.StartsWith("+CREG:") Then
             With text.Substring("+CREG:".Length).Trim
                 Dim ss As String() = .Split(",")
-                ' With 4 fields the stat value is at index 1, otherwise at index 0. Any stat other
-                ' than 0 is shown as registered.
-                Dim shs = IIf(ss.Length = 4, 0, -1)
+                ' A reply to AT+CREG? (2 or 4 fields) starts with the mode and has the stat value at
+                ' index 1; an unsolicited report (1 or 3 fields) has no mode and the stat at index 0.
+                ' Any stat other than 0 is shown as registered.
+                Dim shs = IIf(ss.Length Mod 2 = 0, 0, -1)
                 If CLng(ss(1 + shs)) = 0 Then
                     tmpstr = vbCrLf + "Not Registered in network"
                 Else
                     tmpstr = vbCrLf + "Registered in network"
-                    Select Case CLng(ss(0))
+                    Select Case IIf(shs, -1, CLng(ss(0)))
                         Case 0
                             tmpstr += vbCrLf + "REG messages" + vbTab + "OFF"
                         Case 1

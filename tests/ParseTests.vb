@@ -40,9 +40,12 @@ Public Class ParseTests
         Assert.Equal("Parsed:" & vbCrLf & vbCrLf & "Registered in network" & vbCrLf & "REG messages" & vbTab & vbTab & "ON" & vbCrLf &
                      "PositionChange messages" & vbTab & "ON" & vbCrLf & "Current Position:" & vbTab & vbTab & """919F""" & vbCrLf &
                      "Current Cell:" & vbTab & vbTab & """0957F6C""", Parsed("+CREG: 2,1,""919F"",""0957F6C"""))
-        ' The registration state is the second of four fields, and the only field of one.
+        ' The registration state is the second of a reply's two or four fields, and the first of a
+        ' report's; a report has no mode.
         Assert.Equal("Parsed:" & vbCrLf & vbCrLf & "Not Registered in network", Parsed("+CREG: 2,0,""919F"",""0957F6C"""))
+        Assert.Equal("Parsed:" & vbCrLf & vbCrLf & "Registered in network" & vbCrLf & "REG messages" & vbTab & "OFF", Parsed("+CREG: 0,1"))
         Assert.Equal("Parsed:" & vbCrLf & vbCrLf & "Not Registered in network", Parsed("+CREG: 0"))
+        Assert.Equal("Parsed:" & vbCrLf & vbCrLf & "Registered in network", Parsed("+CREG: 1"))
     End Sub
 
     <Fact>
