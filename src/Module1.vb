@@ -10,7 +10,7 @@ Module Module1
     ''' of RASCONN.
     ''' </summary>
     Declare Auto Function RasEnumConnections Lib "rasapi32.dll" (ByVal lpRasCon As System.IntPtr, ByRef lpcb As Integer, ByRef ByReflpcConnections As Integer) As Integer
-    Declare Function RasGetConnectionStatistics Lib "rasapi32" Alias "RasGetConnectionStatistics" (ByVal hRasConn As Integer, ByVal lpStatistics As Integer) As Integer
+    Declare Function RasGetConnectionStatistics Lib "rasapi32" Alias "RasGetConnectionStatistics" (ByVal hRasConn As IntPtr, ByVal lpStatistics As IntPtr) As Integer
     ''' <summary>
     ''' The array is marshalled both ways, so the first Size field reaches the API and the filled
     ''' entries come back. Unicode is what Auto resolves to on NT-based Windows; Mono can't marshal
@@ -45,7 +45,7 @@ ByVal RasEntryNames As RASENTRYNAME(), ByRef CountOfBytes As Integer, ByRef Coun
         If ret = 603 Then       ' buffer is too small
             Marshal.FreeHGlobal(bufptr)
             bufptr = Marshal.AllocHGlobal(rasOneSize * cActive)
-            Marshal.WriteInt32(bufptr, rasOneSize * cActive)
+            Marshal.WriteInt32(bufptr, rasOneSize)
             ret = RasEnumConnections(bufptr, size, cActive)
         End If
 
@@ -55,7 +55,7 @@ ByVal RasEntryNames As RASENTRYNAME(), ByRef CountOfBytes As Integer, ByRef Coun
             For i = 0 To cActive - 1
                 ' Entries lie back to back, so entry i starts i * rasOneSize bytes into the
                 ' buffer.
-                Dim lpItem As System.IntPtr = New System.IntPtr((bufptr.ToInt32 + (rasOneSize * i)))
+                Dim lpItem As System.IntPtr = New System.IntPtr((bufptr.ToInt64 + (rasOneSize * i)))
                 Dim tmp As RASCONN = DirectCast(Marshal.PtrToStructure(lpItem, t), RASCONN)
                 ras_eset(i) = tmp
             Next
