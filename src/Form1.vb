@@ -268,6 +268,8 @@ Public Class Form1
         ' erases the graph, which is why Activated, GotFocus and ResizeEnd redraw it.
         TextBox1.Refresh()
         g.DrawImage(bm, 0, 0)
+        g.Dispose()
+        bm.Dispose()
     End Sub
 
     Private Sub SelectFontToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles SelectFontToolStripMenuItem.Click
@@ -326,10 +328,16 @@ Public Class Form1
                     ' On right-click, the tray menu background becomes a snapshot of ListBox1 with
                     ' the graph drawn over it.
                     Dim bm As New Bitmap(ListBox1.Width + 32, ListBox1.Height + 32)
-                    Graphics.FromImage(bm).Clear(Color.Black)
+                    Dim g As Graphics = Graphics.FromImage(bm)
+                    g.Clear(Color.Black)
 
                     ListBox1.DrawToBitmap(bm, New Rectangle(0, 0, ListBox1.Width, ListBox1.Height))
-                    Graphics.FromImage(bm).DrawImage(CreateGraph(bm.Height, bm.Width, 0), 0, 0)
+                    Dim graph As Bitmap = CreateGraph(bm.Height, bm.Width, 0)
+                    g.DrawImage(graph, 0, 0)
+                    graph.Dispose()
+                    g.Dispose()
+                    ' The snapshot of the previous right-click is released as this one replaces it.
+                    If .BackgroundImage IsNot Nothing Then .BackgroundImage.Dispose()
                     .BackgroundImage = bm
                 End With
         End Select

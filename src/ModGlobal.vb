@@ -206,6 +206,11 @@ Module ModGlobal
             End If
             If pos = 0 Then pos = statlen - 1 Else pos -= 1
         Next
+        co.Dispose()
+        pc.Dispose()
+        pc2.Dispose()
+        trl.Dispose()
+        g.Dispose()
         Return bitmap
     End Function
     Public statPeakSpeedRx As Integer
