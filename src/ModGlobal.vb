@@ -176,7 +176,7 @@ Module ModGlobal
             If x1 < 0 Then Exit For
             If i Then
                 Dim poc As Integer
-                If pos > 1 Then
+                If pos > 0 Then
                     poc = pos - 1
                 Else
                     poc = statlen - 1
@@ -295,13 +295,13 @@ Module ModGlobal
     End Function
     Public Function ParseLine(ByVal text As String)
         ' All CR and LF characters are removed. Anything not starting with ^ or +, and not OK or
-        ' ERR, returns an empty string.
+        ' ERROR, returns an empty string.
         text = text.Replace(vbCr, vbLf).Replace(vbLf, "").Trim
         If text.StartsWith("^") Then
             Return text
         ElseIf text.StartsWith("+") Then
             Return text
-        ElseIf text = "OK" Or text = "ERR" Then
+        ElseIf text = "OK" Or text = "ERROR" Then
             Return text
         Else
             Return ""
