@@ -252,8 +252,10 @@ Public Class Form1
             End If
             ' A single Replace pass turns CRLF CRLF into one CRLF. Three CRLFs in a row still
             ' leave two.
-            TextBox1.SelectedText = (vbCrLf & outTextBuffer).Replace(vbCrLf & vbCrLf, vbCrLf)
-            outTextBuffer = ""
+            SyncLock outTextLock
+                TextBox1.SelectedText = (vbCrLf & outTextBuffer).Replace(vbCrLf & vbCrLf, vbCrLf)
+                outTextBuffer = ""
+            End SyncLock
             Call DrawGraph()
         End If
 

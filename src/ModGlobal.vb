@@ -9,13 +9,14 @@ Imports System.Text
 Module ModGlobal
 
     Public outTextBuffer As String = ""
-    Private ReadOnly outTextLock As New Object
+    Public ReadOnly outTextLock As New Object
 
     ''' <summary>
     ''' Lines accumulate until a reader takes outTextBuffer, each ending in CRLF.
     ''' </summary>
     Public Sub OutText(line As String)
-        ' A child process's output and error lines arrive on two thread-pool threads at once.
+        ' A child process's output and error lines arrive on two thread-pool threads at once, while
+        ' Form1's timer takes the buffer under the same lock.
         SyncLock outTextLock
             outTextBuffer = outTextBuffer + line + vbCrLf
         End SyncLock
