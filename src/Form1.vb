@@ -109,7 +109,6 @@ Public Class Form1
     End Sub
 
     Private Sub SerialPort1_PinChanged(ByVal sender As Object, ByVal e As System.IO.Ports.SerialPinChangedEventArgs) Handles SerialPort1.PinChanged
-        Dim a As Boolean = SerialPort1.DsrHolding
         Select Case e.EventType
             Case IO.Ports.SerialPinChange.CtsChanged
                 MsgBox("модем недоступен")
@@ -209,7 +208,6 @@ Public Class Form1
         ' Items(0) to Items(6) need seven entries in ListBox1. The designer adds seven
         ' placeholders for this.
         If Connected Then
-            Dim s As String = ""
             With ListBox1
                 .Items(0) = "Принято:               " & modGlobal.FormatBytes(statRx)
                 .Items(1) = "Передано:              " & modGlobal.FormatBytes(statTx)

@@ -29,7 +29,6 @@ Module ModGlobal
     Public Function EnumCOMUSBPorts() As Dictionary(Of String, String)
         On Error Resume Next
         Dim result As New Dictionary(Of String, String)
-        Dim portlist As String = ""
         ' Any registry error is skipped by On Error Resume Next, so a missing key yields an empty
         ' dictionary rather than an exception.
         With Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Enum\USB")
@@ -41,7 +40,6 @@ Module ModGlobal
                         If Not regkey Is Nothing Then
                             Dim portnum As Object = regkey.GetValue("PortName")
                             If Not portnum Is Nothing Then
-                                portlist += Trim(portnum & vbTab & name) + vbCr
                                 ' A port claimed by two USB devices is warned about once per
                                 ' clash, and its entry is replaced by a conflict marker.
                                 If result.ContainsKey(portnum) Then
@@ -64,7 +62,6 @@ Module ModGlobal
 
     Public Sub ProcessBuffer()
         If Buffer.Count > 0 Then
-            Dim iB As Integer = 1
             Do
                 If Buffer.Count < 1 Then Exit Do
                 Dim Line As String = Buffer.Item(1)
@@ -95,8 +92,6 @@ Module ModGlobal
             Loop While Buffer.Count > 0
         End If
         Dim Nowt As DateTime = Now
-        Dim lastSecond As Integer = LastDSFLOWRPTat.Second
-        Dim nowSecond As Integer = Nowt.Second
         ' Without a flow report for 2.5 seconds the link is treated as dropped. The stamp is moved
         ' to half a second ago, so the check fires again every 2 seconds and each time adds a -1
         ' gap point.
@@ -393,11 +388,10 @@ Module ModGlobal
         Return tmpstr
     End Function
     Function decodePDU(ByVal strIn As String)
-        Dim i, j, nextByte, n, charLen, incomplete, srcBits
+        Dim i, j, nextByte, n, charLen, srcBits
 
         nextByte = 0
         charLen = 7
-        incomplete = 0
         srcBits = 0
         Dim tempStr As String = ""
         ' Unpacks GSM 7-bit packed text: every 7 input bytes (14 hex digits) yield 8 characters,
@@ -431,7 +425,7 @@ Module ModGlobal
         'using the Gateway design, the "less significant" bits of the bytes
         'are used for the incoming septets. The words are rotated to the
         'left and padded in the leftmost byte.
-        Dim destByte, bytesToStrip, i, srcByte, mask As Integer
+        Dim destByte, bytesToStrip, i, mask As Integer
 
         Dim tempStr As String = ""
         'We will pad a NULL character at the end of the message in the event
@@ -446,7 +440,6 @@ Module ModGlobal
             ' output byte of its own.
             If bytesToStrip <> 8 Then
                 destByte = Asc(strIn.Substring(i, 1)) >> (i Mod 8)
-                srcByte = destByte
                 mask = (1 << bytesToStrip) - 1
                 destByte = (Asc(strIn.Substring(i + 1, 1)) And mask) << (8 - bytesToStrip) Or destByte
 

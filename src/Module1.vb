@@ -56,8 +56,7 @@ ByVal RasEntryNames As RASENTRYNAME(), ByRef CountOfBytes As Integer, ByRef Coun
                 ' Entries lie back to back, so entry i starts i * rasOneSize bytes into the
                 ' buffer.
                 Dim lpItem As System.IntPtr = New System.IntPtr((bufptr.ToInt64 + (rasOneSize * i)))
-                Dim tmp As RASCONN = DirectCast(Marshal.PtrToStructure(lpItem, t), RASCONN)
-                ras_eset(i) = tmp
+                ras_eset(i) = DirectCast(Marshal.PtrToStructure(lpItem, t), RASCONN)
             Next
             ' PtrToStructure copied each entry into managed memory, so the buffer can be freed
             ' here.
@@ -75,7 +74,6 @@ ByVal RasEntryNames As RASENTRYNAME(), ByRef CountOfBytes As Integer, ByRef Coun
         Dim lpStatistics As IntPtr = Nothing
         Dim StatSize As Integer
         Dim Stats As New RAS_STATS
-        lpStatistics = New IntPtr()
         StatSize = Marshal.SizeOf(Stats)
         lpStatistics = Marshal.AllocHGlobal(StatSize)
         ' dwSize must hold the structure size before the call.
@@ -147,7 +145,6 @@ ByVal RasEntryNames As RASENTRYNAME(), ByRef CountOfBytes As Integer, ByRef Coun
     End Function
 
     Private Function GetRasEntries(ByVal phonebook As String, ByVal count As Integer) As RASENTRYNAME()
-        Dim Ret As Integer
         Dim bytes As Integer
         Dim numberOfEntries As Integer
         Dim RASENTRYNAMEsize As Integer
@@ -159,7 +156,7 @@ ByVal RasEntryNames As RASENTRYNAME(), ByRef CountOfBytes As Integer, ByRef Coun
         RasEntNames(0).Size = RASENTRYNAMEsize
 
         bytes = RASENTRYNAMEsize * numberOfEntries
-        Ret = RasEnumEntries(Nothing, phonebook, RasEntNames, bytes, numberOfEntries)
+        RasEnumEntries(Nothing, phonebook, RasEntNames, bytes, numberOfEntries)
 
         ' The API reported more entries than fit, so the call is retried with exactly that
         ' capacity.

@@ -51,13 +51,6 @@ Namespace Global.System.IO.Ports
             End Get
         End Property
 
-        ''' <summary>The line is up while the other end of the port is there.</summary>
-        Public ReadOnly Property DsrHolding As Boolean
-            Get
-                Return IsOpen AndAlso reader.IsAlive
-            End Get
-        End Property
-
         Public Sub Open()
             fd = sys_open(PortName, O_RDWR Or O_NOCTTY)
             If fd < 0 Then Throw New IOException("The port '" & PortName & "' does not exist.")
