@@ -119,7 +119,7 @@ Public Class Form1
         If e.KeyCode = Keys.Enter Then
             OutText(vbCrLf)
             ' Lines starting with "." are handled by the program and are never sent to the modem.
-            If ComboBox2.Text.ToUpper.StartsWith(".") Then
+            If ComboBox2.Text.StartsWith(".") Then
                 modInternalComands.ParseInternalCommand(ComboBox2.Text)
             ElseIf SerialPort1.IsOpen Then
                 SerialPort1.WriteLine(ComboBox2.Text & vbCrLf)

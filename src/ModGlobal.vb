@@ -398,7 +398,7 @@ Module ModGlobal
         ' so 14 hex digits decode to 8 characters. srcBits cycles 0..6 and carries the leftover
         ' high bits of each byte into the next character.
         For j = 0 To strIn.Length - 1 Step 2
-            n = Asc(Chr(Val("&h" + strIn.Substring(j, 2))))
+            n = Val("&h" + strIn.Substring(j, 2))
             i = ((n And ((1 << (charLen - srcBits)) - 1)) << srcBits) _
                     Or nextByte
             nextByte = (n >> (charLen - srcBits)) And (1 << (srcBits + 1)) - 1
@@ -444,7 +444,7 @@ Module ModGlobal
                 destByte = (Asc(strIn.Substring(i + 1, 1)) And mask) << (8 - bytesToStrip) Or destByte
 
                 'Output leading zeroes if necessary
-                tempStr &= Hex(destByte).PadLeft(2, "0").ToUpper()
+                tempStr &= Hex(destByte).PadLeft(2, "0")
             End If
         Next
         Return tempStr

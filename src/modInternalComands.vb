@@ -42,7 +42,7 @@ Module modInternalComands
                     Dim errString As String = New String(Chr(0), 256)
                     Dim ret As Integer = RasGetErrorString(errNumber, errString, Len(errString))
                     If ret = 0 Then
-                        OutText("The description for RAS error #" & errNumber & " is:" & Chr(13) & Chr(10) & errString)
+                        OutText("The description for RAS error #" & errNumber & " is:" & vbCrLf & errString)
                     Else
                         OutText("Вызов RasGetErrorString() для кода" & errNumber & " вернул ошибку: " & ret)
                     End If
@@ -147,7 +147,7 @@ Module modInternalComands
         End Select
 
         ' A blank line closes the output of each internal command.
-        OutText(Chr(13) & Chr(10))
+        OutText(vbCrLf)
     End Sub
 
 
@@ -196,7 +196,7 @@ Module modInternalComands
 
     Private Sub proc_OutputDataReceived(ByVal text As String) Handles proc.OutputDataReceived
         ' Lines holding only CR, LF or spaces are dropped.
-        If Trim(text.Replace(Chr(13), " ").Replace(Chr(10), " ")).Length > 0 Then
+        If Trim(text.Replace(vbCr, " ").Replace(vbLf, " ")).Length > 0 Then
             OutText(text)
         End If
     End Sub
