@@ -43,14 +43,14 @@ Public Class Form1
         ComboBox1.Items.Clear() 'сбросим список
         ' The "COM" prefix is stripped so the port numbers can be sorted as integers, which puts
         ' COM10 after COM9 rather than after COM1.
-        Dim za() As String = Join(IO.Ports.SerialPort.GetPortNames, " ").Replace("COM", "").Split(" ", 256, StringSplitOptions.RemoveEmptyEntries)
-        Dim ia(za.Length - 1)
-        For i As Integer = 0 To za.Length - 1
-            ia(i) = CInt(za(i))
+        Dim numberTexts() As String = Join(IO.Ports.SerialPort.GetPortNames, " ").Replace("COM", "").Split(" ", 256, StringSplitOptions.RemoveEmptyEntries)
+        Dim portNumbers(numberTexts.Length - 1)
+        For i As Integer = 0 To numberTexts.Length - 1
+            portNumbers(i) = CInt(numberTexts(i))
         Next i
-        Array.Sort(ia)
+        Array.Sort(portNumbers)
         Dim s As String = ""
-        For Each i In ia
+        For Each i In portNumbers
             If USBports.ContainsKey("COM" & i) Then
                 s = "COM" & i & vbTab & " (" & USBports("COM" & i) & ")"
             Else

@@ -9,7 +9,7 @@ Module Module1
     ''' Auto resolves to the Unicode entry point on NT-based Windows, which matches the CharSet.Auto
     ''' of RASCONN.
     ''' </summary>
-    Declare Auto Function RasEnumConnections Lib "rasapi32.dll" (ByVal lpRasCon As System.IntPtr, ByRef lpcb As Integer, ByRef ByReflpcConnections As Integer) As Integer
+    Declare Auto Function RasEnumConnections Lib "rasapi32.dll" (ByVal lpRasCon As System.IntPtr, ByRef lpcb As Integer, ByRef lpcConnections As Integer) As Integer
     Declare Function RasGetConnectionStatistics Lib "rasapi32" Alias "RasGetConnectionStatistics" (ByVal hRasConn As IntPtr, ByVal lpStatistics As IntPtr) As Integer
     ''' <summary>
     ''' The array is marshalled both ways, so the first Size field reaches the API and the filled
