@@ -108,8 +108,8 @@ Module ModGlobal
     Public statDuration As DateTime
     Public statRx As Integer
     Public statTx As Integer
-    Public statRx2 As Integer
-    Public statTx2 As Integer
+    Public statRxRate As Integer
+    Public statTxRate As Integer
 
     Public statlen As Integer = 512
     Public rs(statlen) As Integer
@@ -126,9 +126,9 @@ Module ModGlobal
         Dim g As Graphics = Graphics.FromImage(bitmap)
         g.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
         Dim HMax As Integer
-        Dim Hmaxs As Single
+        Dim levelScale As Single
         Dim HMaxL As Integer = 31
-        Dim co As Pen
+        Dim gridPen As Pen
         ' This scans index statlen too. AddPoint never writes that slot, so it stays 0 and does
         ' not affect the maxima.
         For i As Integer = 0 To statlen
@@ -142,70 +142,70 @@ Module ModGlobal
         ' The signal axis is never scaled below level 31, which then sits at 31 / 35.1, about 88%
         ' of the height.
         If HMaxL > 31 Then
-            Hmaxs = height / (1 + HMaxL * 1.1)
+            levelScale = height / (1 + HMaxL * 1.1)
         Else
-            Hmaxs = height / (31 + 4.1)
+            levelScale = height / (31 + 4.1)
 
         End If
-        co = New Pen(Color.FromArgb(AlphaLevel * 0.6, 0, 255, 0), 1)
+        gridPen = New Pen(Color.FromArgb(AlphaLevel * 0.6, 0, 255, 0), 1)
         For x As Integer = 0 To width Step 15
-            g.DrawLine(co, x, 0, x, height)
+            g.DrawLine(gridPen, x, 0, x, height)
         Next
         For y As Integer = 0 To height Step 15
-            g.DrawLine(co, 0, y, width, y)
+            g.DrawLine(gridPen, 0, y, width, y)
         Next
 
-        Dim pc As Pen = New Pen(RxColor, 2)
-        Dim pc2 As Pen = New Pen(TxColor, 2)
-        Dim trl As Pen = New Pen(LevelColor, 2)
+        Dim rxPen As Pen = New Pen(RxColor, 2)
+        Dim txPen As Pen = New Pen(TxColor, 2)
+        Dim levelPen As Pen = New Pen(LevelColor, 2)
         Dim pos As Integer = apos
         Dim ps As Integer = 4
         Dim x1 As Integer
         Dim r1 As Single
         Dim l1 As Single
-        Dim s1 As Single
-        Dim t1 As Single
+        Dim r0 As Single
+        Dim l0 As Single
         ' This walks back from the newest sample at the right edge, 4 px per sample. At i = 0 no
         ' segment is drawn, because a segment needs two points.
         For i As Integer = 0 To statlen - 1
             x1 = bitmap.Width - i * ps
             If x1 < 0 Then Exit For
             If i Then
-                Dim poc As Integer
+                Dim prev As Integer
                 If pos > 0 Then
-                    poc = pos - 1
+                    prev = pos - 1
                 Else
-                    poc = statlen - 1
+                    prev = statlen - 1
                 End If
                 r1 = rs(pos) * yscale
                 ' Negative values (gap points) are pushed to -height, so their segments fall below
                 ' the bitmap.
                 If r1 < 0 Then r1 = 0 - height
-                Dim t11 As Single = ts(pos) * yscale
-                If t11 < 0 Then t11 = 0 - height
-                l1 = sl(pos) * Hmaxs
-                If l1 < 0 Then l1 = 0 - height
-                s1 = rs(poc) * yscale
-                If s1 < 0 Then s1 = 0 - height
-                Dim t12 As Single = ts(poc) * yscale
-                If t12 < 0 Then t12 = 0 - height
-                t1 = sl(poc) * Hmaxs
+                Dim t1 As Single = ts(pos) * yscale
                 If t1 < 0 Then t1 = 0 - height
+                l1 = sl(pos) * levelScale
+                If l1 < 0 Then l1 = 0 - height
+                r0 = rs(prev) * yscale
+                If r0 < 0 Then r0 = 0 - height
+                Dim t0 As Single = ts(prev) * yscale
+                If t0 < 0 Then t0 = 0 - height
+                l0 = sl(prev) * levelScale
+                If l0 < 0 Then l0 = 0 - height
                 ' Each series is drawn twice, 1 px apart, for thickness. The Tx lines are offset
                 ' upward so they stay visible over Rx.
-                g.DrawLine(pc, x1 - ps + 1, height - 2 - s1, x1 + 1, height - 2 - r1)
-                g.DrawLine(pc, x1 - ps + 0, height - 3 - s1, x1 + 0, height - 3 - r1)
-                g.DrawLine(pc2, x1 - ps + 2, height - 4 - t12, x1 + 2, height - 4 - t11)
-                g.DrawLine(pc2, x1 - ps + 3, height - 5 - t12, x1 + 3, height - 5 - t11)
-                g.DrawLine(trl, x1 - ps + 1, height - 3 - t1, x1 + 1, height - 3 - l1)
-                g.DrawLine(trl, x1 - ps + 2, height - 4 - t1, x1 + 2, height - 4 - l1)
+                g.DrawLine(rxPen, x1 - ps + 1, height - 2 - r0, x1 + 1, height - 2 - r1)
+                g.DrawLine(rxPen, x1 - ps + 0, height - 3 - r0, x1 + 0, height - 3 - r1)
+                g.DrawLine(txPen, x1 - ps + 2, height - 4 - t0, x1 + 2, height - 4 - t1)
+                g.DrawLine(txPen, x1 - ps + 3, height - 5 - t0, x1 + 3, height - 5 - t1)
+                g.DrawLine(levelPen, x1 - ps + 1, height - 3 - l0, x1 + 1, height - 3 - l1)
+                g.DrawLine(levelPen, x1 - ps + 2, height - 4 - l0, x1 + 2, height - 4 - l1)
             End If
             If pos = 0 Then pos = statlen - 1 Else pos -= 1
         Next
-        co.Dispose()
-        pc.Dispose()
-        pc2.Dispose()
-        trl.Dispose()
+        gridPen.Dispose()
+        rxPen.Dispose()
+        txPen.Dispose()
+        levelPen.Dispose()
         g.Dispose()
         Return bitmap
     End Function
@@ -247,23 +247,23 @@ Module ModGlobal
         ' A report must have exactly 7 comma fields, or an exception is thrown.
         If statlines.Length <> 7 Then Throw New Exception("Получена некорректная строка статистики" + report)
         ' A hex field converts through its "&H" form, so "000D406A" becomes 868458.
-        statTx2 = "&H" + statlines(1)
-        statRx2 = "&H" + statlines(2)
+        statTxRate = "&H" + statlines(1)
+        statRxRate = "&H" + statlines(2)
         statTx = "&H" + statlines(3)
         statRx = "&H" + statlines(4)
         ' When either rate field starts with 7FFFF, both rates become -1, which plots as a gap.
         If (statlines(1).StartsWith("7FFFF") Or statlines(2).StartsWith("7FFFF")) Then
             Beep()
-            statTx2 = -1
-            statRx2 = -1
+            statTxRate = -1
+            statRxRate = -1
         End If
         ' The speed is half the reported rate field, and the peaks only ever rise.
-        statSpeedRx = statRx2 / 2
-        statSpeedTx = statTx2 / 2
+        statSpeedRx = statRxRate / 2
+        statSpeedTx = statTxRate / 2
         If statSpeedRx > statPeakSpeedRx Then statPeakSpeedRx = statSpeedRx
         If statSpeedTx > statPeakSpeedTx Then statPeakSpeedTx = statSpeedTx
         statDuration = TimeSerial(0, 0, "&H" + statlines(0))
-        AddPoint(statRx2, statTx2, rssirep)
+        AddPoint(statRxRate, statTxRate, rssirep)
         '"^DSFLOWRPT:00056EB4,00000000,00000000,00000000,00000000,0539,0539"
         '"^DSFLOWRPT:00056EB4,00000000,00000000,000D406A,0000AB06,0539,0399"
     End Sub
@@ -319,12 +319,12 @@ Module ModGlobal
                 ' A reply to AT+CREG? (2 or 4 fields) starts with the mode and has the stat value at
                 ' index 1; an unsolicited report (1 or 3 fields) has no mode and the stat at index 0.
                 ' Any stat other than 0 is shown as registered.
-                Dim shs = IIf(ss.Length Mod 2 = 0, 0, -1)
-                If CLng(ss(1 + shs)) = 0 Then
+                Dim shift = IIf(ss.Length Mod 2 = 0, 0, -1)
+                If CLng(ss(1 + shift)) = 0 Then
                     tmpstr = vbCrLf + "Not Registered in network"
                 Else
                     tmpstr = vbCrLf + "Registered in network"
-                    Select Case IIf(shs, -1, CLng(ss(0)))
+                    Select Case IIf(shift, -1, CLng(ss(0)))
                         Case 0
                             tmpstr += vbCrLf + "REG messages" + vbTab + "OFF"
                         Case 1
@@ -356,8 +356,8 @@ Module ModGlobal
 
         ' Only the first line is parsed. A field that fails Integer.TryParse becomes 0, not 99.
         text = Split(text, vbCr)(0).Trim()
-        Dim As1 As String = text.Substring("+CSQ:".Length)
-        Dim Result As String() = Split(As1, ",")
+        Dim csqText As String = text.Substring("+CSQ:".Length)
+        Dim Result As String() = Split(csqText, ",")
         Integer.TryParse(Result(0), rss)
         Integer.TryParse(Result(1), ber)
 
@@ -370,10 +370,10 @@ Module ModGlobal
         End If
 
         If (ber <> 99) Then
-            Dim terst = 0.2 + (0.2 * ber)
+            Dim errorRate = 0.2 + (0.2 * ber)
             ' ber 7 is the top class, so 1.6 is shown as a lower bound.
-            Dim summ = (IIf(ber = 7, " or greater", ""))
-            tmpstr += vbCrLf & "Bit Error Rate is: " & terst & summ
+            Dim suffix = (IIf(ber = 7, " or greater", ""))
+            tmpstr += vbCrLf & "Bit Error Rate is: " & errorRate & suffix
         Else
             tmpstr += (vbCrLf & "Bit Error Rate not known or not detectable")
         End If
@@ -425,7 +425,7 @@ Module ModGlobal
         'using the Gateway design, the "less significant" bits of the bytes
         'are used for the incoming septets. The words are rotated to the
         'left and padded in the leftmost byte.
-        Dim destByte, bytesToStrip, i, mask As Integer
+        Dim destByte, bitsToStrip, i, mask As Integer
 
         Dim tempStr As String = ""
         'We will pad a NULL character at the end of the message in the event
@@ -434,14 +434,14 @@ Module ModGlobal
         strIn &= Chr(0)
         For i = 0 To strIn.Length - 2
             'Determine how many bits we must strip from each byte
-            bytesToStrip = (i Mod 8) + 1
+            bitsToStrip = (i Mod 8) + 1
 
             ' Every eighth character was fully shifted into the previous byte, so it produces no
             ' output byte of its own.
-            If bytesToStrip <> 8 Then
+            If bitsToStrip <> 8 Then
                 destByte = Asc(strIn.Substring(i, 1)) >> (i Mod 8)
-                mask = (1 << bytesToStrip) - 1
-                destByte = (Asc(strIn.Substring(i + 1, 1)) And mask) << (8 - bytesToStrip) Or destByte
+                mask = (1 << bitsToStrip) - 1
+                destByte = (Asc(strIn.Substring(i + 1, 1)) And mask) << (8 - bitsToStrip) Or destByte
 
                 'Output leading zeroes if necessary
                 tempStr &= Hex(destByte).PadLeft(2, "0")
