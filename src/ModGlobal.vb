@@ -431,7 +431,7 @@ Module ModGlobal
         'We will pad a NULL character at the end of the message in the event
         'it is 7 bytes minus 1 bit long or greater but falls short of
         '8 bytes minus 1 bit.
-        strIn &= Chr(0)
+        strIn &= vbNullChar
         For i = 0 To strIn.Length - 2
             'Determine how many bits we must strip from each byte
             bitsToStrip = (i Mod 8) + 1

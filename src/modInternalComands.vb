@@ -39,7 +39,7 @@ Module modInternalComands
                 If errNumber >= 0 Then
                     ' The API fills these 256 NUL characters in place, and their length is passed
                     ' as the buffer size.
-                    Dim errString As String = New String(Chr(0), 256)
+                    Dim errString As String = New String(vbNullChar, 256)
                     Dim ret As Integer = RasGetErrorString(errNumber, errString, Len(errString))
                     If ret = 0 Then
                         OutText("The description for RAS error #" & errNumber & " is:" & vbCrLf & errString)
